@@ -67,7 +67,8 @@ Public Class RelatorioCaraterizacaoTurmasTests
     <Fact>
     Public Sub LayoutCabecalho_PoeOsDadosDaTurma_EAOrientacao()
         Dim relatorio = Corpo(True)
-        Layout(True).LayoutCabecalho(relatorio, Layout(True))
+        Dim dados = Layout(True)
+        dados.LayoutCabecalho(relatorio, dados)
 
         Assert.True(relatorio.PageSettings.Landscape)
         Dim cabecalho = Textos(relatorio.Items.OfType(Of PageHeaderSection)().Single())
@@ -100,7 +101,8 @@ Public Class RelatorioCaraterizacaoTurmasTests
     <Fact>
     Public Sub LayoutRepor_DaUmPdfComCabecalhoCorpoERodape()
         Dim relatorio = Corpo(False, Grupo(1, "Alunos", Categoria("Género", True, 0, "Feminino", "Masculino")))
-        Dim texto = Poppler("pdftotext", Layout(False).LayoutRepor(relatorio, Layout(False)))
+        Dim dados = Layout(False)
+        Dim texto = Poppler("pdftotext", dados.LayoutRepor(relatorio, dados))
 
         For Each esperado In {"Agrupamento de Teste", "Caracterização da Turma", "Escola Básica de Teste", "Alunos", "Género", "Feminino", "Masculino", "Total", "Rua do Teste, 2", "Página 1 de 1"}
             Assert.Contains(esperado, texto)
@@ -186,7 +188,8 @@ Public Class RelatorioCaraterizacaoTurmasTests
     Public Sub MuitosGrupos_DaoVariasPaginas_CadaUmaComCabecalhoERodape()
         Dim grupos = Enumerable.Range(1, 5).Select(Function(i) Grupo(i, "Grupo " & i,
             Categoria("A", True, 0, "1", "2", "3", "4", "5"), Categoria("B", True, 0, "1", "2", "3", "4", "5"))).ToArray()
-        Dim paginas = Poppler("pdftotext", Layout(False).LayoutRepor(Corpo(False, grupos), Layout(False))).Split(ChrW(12)).Where(Function(p) p.Trim() <> "").ToList()
+        Dim dados = Layout(False)
+        Dim paginas = Poppler("pdftotext", dados.LayoutRepor(Corpo(False, grupos), dados)).Split(ChrW(12)).Where(Function(p) p.Trim() <> "").ToList()
 
         Assert.True(paginas.Count > 1)
         For i = 1 To paginas.Count

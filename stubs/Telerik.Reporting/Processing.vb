@@ -105,7 +105,8 @@ Namespace Global.Telerik.Reporting.Processing
                     Desenha(colocado.Item1, colocado.Item2, colocado.Item3, If(detalhe Is Nothing, Nothing, detalhe.Style.Font.Size))
                 Next
                 Desenha(rodape, margens.Left.Points, yRodape, Nothing)
-                Dim fluxo = Adiciona(Latin1.GetBytes("<< /Length " & Latin1.GetByteCount(conteudo.ToString()) & " >>" & vbLf & "stream" & vbLf & conteudo.ToString() & "endstream"))
+                Dim desenho = Latin1.GetBytes(conteudo.ToString())
+                Dim fluxo = Adiciona(Latin1.GetBytes("<< /Length " & desenho.Length & " >>" & vbLf & "stream" & vbLf).Concat(desenho).Concat(Latin1.GetBytes("endstream")).ToArray())
                 folhas.Add(Adiciona(Latin1.GetBytes("<< /Type /Page /Parent 2 0 R /MediaBox [0 0 " & N(larguraPagina) & " " & N(alturaPagina) & "] /Resources 4 0 R /Contents " & fluxo & " 0 R >>")) & " 0 R")
             Next
             objetos(0) = Latin1.GetBytes("<< /Type /Catalog /Pages 2 0 R >>")
