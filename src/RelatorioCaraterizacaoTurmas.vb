@@ -45,7 +45,6 @@ Public Class RelatorioCaraterizacaoTurmas
         '
         Me.pageFooterSection1.Height = Telerik.Reporting.Drawing.Unit.Cm(3.0R)
         Me.pageFooterSection1.Name = "pageFooterSection1"
-        Me.pageFooterSection1.Items.Add(New Telerik.Reporting.TextBox() With {.Value = "1"})
         '
         'TabelaPaineis
         '
@@ -210,7 +209,7 @@ Public Class RelatorioCaraterizacaoTurmas
                 aplicaCaixaTexto(textboxAnoLetivo, 1, 15, 0, 37, BorderType.None, Color.White, marque)
                 textboxAnoLetivo.Value = "Escola :"
 
-                aplicaCaixaTexto(valorEscola, 1, 175, 16, 37, BorderType.None, Color.White, marque)
+                aplicaCaixaTexto(valorEscola, 1, 260, 16, 37, BorderType.None, Color.White, marque)
                 valorEscola.Value = layoutREPORT.Escola
 
 
@@ -282,7 +281,7 @@ Public Class RelatorioCaraterizacaoTurmas
                 aplicaCaixaTexto(textboxAnoLetivo, 1, 15, 0, 37, BorderType.None, Color.White, marque)
                 textboxAnoLetivo.Value = "Escola :"
 
-                aplicaCaixaTexto(valorEscola, 1, 260, 16, 37, BorderType.None, Color.White, marque)
+                aplicaCaixaTexto(valorEscola, 1, 175, 16, 37, BorderType.None, Color.White, marque)
                 valorEscola.Value = layoutREPORT.Escola
 
 
@@ -338,10 +337,6 @@ Public Class RelatorioCaraterizacaoTurmas
 
             'Definir altura do painel
             painelCabecalho.Height = Telerik.Reporting.Drawing.Unit.Mm(60)
-
-            'adicionar os limpar e retornar as caixas incializadas anteriormente
-            Dim items As ReportItemBase() = {textboxAnoLetivo, valorEscola, flagOrientacao, cruzViolet, cruzGray, agr, anoTitulo, valorAno, textboxTurma, valorTurma, anoLetivo, valorAnoLetivo}
-            relatorio.pageHeaderSection1.Items.AddRange(items)
 
         End Sub
 
@@ -436,8 +431,6 @@ Public Class RelatorioCaraterizacaoTurmas
             pageFooter.Style.Font.Size = Telerik.Reporting.Drawing.Unit.Mm(2.5)
 
             relatorio.PageSettings.Landscape = layoutREPORT.orientacaoFolha
-
-            relatorio.pageFooterSection1.Items.AddRange({cruzAzulBaixo, email, fax, data, morada, pagina, telefone, titulo_1})
 
             Return relatorio
         End Function
@@ -677,10 +670,6 @@ Public Class RelatorioCaraterizacaoTurmas
             ' Adds one child group per call under the last row group. GroupKeepTogether, set
             ' above, asks the renderer not to split a group across pages.
             relatorioReal.TabelaPaineis.RowGroups(relatorioReal.TabelaPaineis.RowGroups.Count - 1).ChildGroups.Add(grupoTablePaineis)
-
-
-            'Adição dos paineis para ao Relatório
-            relatorioReal.Items.Add(relatorioReal.detail)
 
             Return relatorioReal
 

@@ -64,17 +64,22 @@ Public Class RelatorioCaraterizacaoTurmasTests
         Assert.Equal({"11", "1", "12", "2", "13", "3", "Idade"}, Textos(linhas(0).Items.OfType(Of Panel)().Last()))
     End Sub
 
-    <Fact>
-    Public Sub LayoutCabecalho_PoeOsDadosDaTurma_EAOrientacao()
-        Dim relatorio = Corpo(True)
-        Dim dados = Layout(True)
+    <Theory>
+    <InlineData(False, 210)>
+    <InlineData(True, 297)>
+    Public Sub LayoutCabecalho_PoeOsDadosDaTurma_EAOrientacao(paisagem As Boolean, larguraFolha As Double)
+        Dim relatorio = Corpo(paisagem)
+        Dim dados = Layout(paisagem)
         dados.LayoutCabecalho(relatorio, dados)
 
-        Assert.True(relatorio.PageSettings.Landscape)
+        Assert.Equal(paisagem, relatorio.PageSettings.Landscape)
         Dim cabecalho = Textos(relatorio.Items.OfType(Of PageHeaderSection)().Single())
         For Each esperado In {"Escola Básica de Teste", "Agrupamento de Teste", "8.º", "B", "2026/2027", "Caracterização da Turma"}
             Assert.Contains(esperado, cabecalho)
         Next
+        ' The school's name box ends on the sheet, right of the 10 mm left margin.
+        Dim escola = relatorio.Items.OfType(Of PageHeaderSection)().Single().Items.OfType(Of TextBox)().Single(Function(t) t.Value = dados.Escola)
+        Assert.InRange(10 + escola.Location.X.Value + escola.Width.Value, 0, larguraFolha)
     End Sub
 
     <Fact>
@@ -89,6 +94,7 @@ Public Class RelatorioCaraterizacaoTurmasTests
             Assert.Contains(esperado, rodape)
         Next
         Assert.DoesNotContain("Tel:999", rodape)
+        Assert.DoesNotContain("1", rodape)
     End Sub
 
     <Fact>
