@@ -73,12 +73,12 @@ Public Class RelatorioCaraterizacaoTurmasTests
         dados.LayoutCabecalho(relatorio, dados)
 
         Assert.Equal(paisagem, relatorio.PageSettings.Landscape)
-        Dim cabecalho = Textos(relatorio.Items.OfType(Of PageHeaderSection)().Single())
+        Dim cabecalho = relatorio.Items.OfType(Of PageHeaderSection)().Single()
         For Each esperado In {"Escola Básica de Teste", "Agrupamento de Teste", "8.º", "B", "2026/2027", "Caracterização da Turma"}
-            Assert.Contains(esperado, cabecalho)
+            Assert.Contains(esperado, Textos(cabecalho))
         Next
         ' The school's name box ends on the sheet, right of the 10 mm left margin.
-        Dim escola = relatorio.Items.OfType(Of PageHeaderSection)().Single().Items.OfType(Of TextBox)().Single(Function(t) t.Value = dados.Escola)
+        Dim escola = cabecalho.Items.OfType(Of TextBox)().Single(Function(t) t.Value = dados.Escola)
         Assert.InRange(10 + escola.Location.X.Value + escola.Width.Value, 0, larguraFolha)
     End Sub
 

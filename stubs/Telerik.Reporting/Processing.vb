@@ -105,8 +105,7 @@ Namespace Global.Telerik.Reporting.Processing
                     Desenha(colocado.Item1, colocado.Item2, colocado.Item3, If(detalhe Is Nothing, Nothing, detalhe.Style.Font.Size))
                 Next
                 Desenha(rodape, margens.Left.Points, yRodape, Nothing)
-                Dim desenho = Latin1.GetBytes(conteudo.ToString())
-                Dim fluxo = Adiciona(Latin1.GetBytes("<< /Length " & desenho.Length & " >>" & vbLf & "stream" & vbLf).Concat(desenho).Concat(Latin1.GetBytes("endstream")).ToArray())
+                Dim fluxo = AdicionaFluxo("", Latin1.GetBytes(conteudo.ToString()))
                 folhas.Add(Adiciona(Latin1.GetBytes("<< /Type /Page /Parent 2 0 R /MediaBox [0 0 " & N(larguraPagina) & " " & N(alturaPagina) & "] /Resources 4 0 R /Contents " & fluxo & " 0 R >>")) & " 0 R")
             Next
             objetos(0) = Latin1.GetBytes("<< /Type /Catalog /Pages 2 0 R >>")
@@ -143,6 +142,11 @@ Namespace Global.Telerik.Reporting.Processing
         Private Function Adiciona(corpo As Byte()) As Integer
             objetos.Add(corpo)
             Return objetos.Count
+        End Function
+
+        ''' <summary>Adds a stream object: the dictionary's entries, its Length, then the data.</summary>
+        Private Function AdicionaFluxo(entradas As String, dados As Byte()) As Integer
+            Return Adiciona(Latin1.GetBytes("<< " & entradas & "/Length " & dados.Length & " >>" & vbLf & "stream" & vbLf).Concat(dados).Concat(Latin1.GetBytes(vbLf & "endstream")).ToArray())
         End Function
 
         Private Shared Function N(valor As Double) As String
@@ -256,9 +260,8 @@ Namespace Global.Telerik.Reporting.Processing
             If Not imagens.TryGetValue(caixa, numero) Then
                 Using jpeg As New MemoryStream()
                     figura.Save(jpeg, System.Drawing.Imaging.ImageFormat.Jpeg)
-                    Dim cabeca = Latin1.GetBytes("<< /Type /XObject /Subtype /Image /Width " & figura.Width & " /Height " & figura.Height &
-                        " /ColorSpace /DeviceRGB /BitsPerComponent 8 /Filter /DCTDecode /Length " & jpeg.Length & " >>" & vbLf & "stream" & vbLf)
-                    numero = Adiciona(cabeca.Concat(jpeg.ToArray()).Concat(Latin1.GetBytes(vbLf & "endstream")).ToArray())
+                    numero = AdicionaFluxo("/Type /XObject /Subtype /Image /Width " & figura.Width & " /Height " & figura.Height &
+                        " /ColorSpace /DeviceRGB /BitsPerComponent 8 /Filter /DCTDecode ", jpeg.ToArray())
                 End Using
                 imagens(caixa) = numero
             End If
