@@ -61,8 +61,6 @@ Public Class RelatorioCaraterizacaoTurmas
         tableGroup2.Name = "detailTableGroup"
         Me.TabelaPaineis.RowGroups.Add(tableGroup2)
         Me.TabelaPaineis.Size = New Telerik.Reporting.Drawing.SizeU(Telerik.Reporting.Drawing.Unit.Cm(2.5399999618530273R), Telerik.Reporting.Drawing.Unit.Cm(1.2699999809265137R))
-        Me.TabelaPaineis.Name = "TabelaPaineis"
-        Me.TabelaPaineis.Size = New Telerik.Reporting.Drawing.SizeU(Telerik.Reporting.Drawing.Unit.Cm(2.5399999618530273R), Telerik.Reporting.Drawing.Unit.Cm(1.2699999809265137R))
         '
         'RelatorioTelerikRunTime
         '
