@@ -152,9 +152,9 @@ Public Class RelatorioCaraterizacaoTurmas
 
         Public Sub LayoutCabecalho(ByVal relatorio As RelatorioCaraterizacaoTurmas, ByVal layoutREPORT As LayoutReport)
 
-            Dim cruzViolet As New Telerik.Reporting.TextBox(), cruzGray As New Telerik.Reporting.TextBox(), agr As New Telerik.Reporting.TextBox(), anoTitulo As New Telerik.Reporting.TextBox(), valorAno As New Telerik.Reporting.TextBox()
+            Dim linhaPreta As New Telerik.Reporting.TextBox(), linhaCinzenta As New Telerik.Reporting.TextBox(), agr As New Telerik.Reporting.TextBox(), anoTitulo As New Telerik.Reporting.TextBox(), valorAno As New Telerik.Reporting.TextBox()
             Dim textboxTurma As New Telerik.Reporting.TextBox(), valorTurma As New Telerik.Reporting.TextBox(), anoLetivo As New Telerik.Reporting.TextBox(), valorAnoLetivo As New Telerik.Reporting.TextBox()
-            Dim flagOrientacao As New Telerik.Reporting.TextBox(), textboxAnoLetivo As New Telerik.Reporting.TextBox()
+            Dim tituloRelatorio As New Telerik.Reporting.TextBox(), textboxEscola As New Telerik.Reporting.TextBox()
             Dim valorEscola As New Telerik.Reporting.TextBox(), imgCentro As System.Drawing.Image = Nothing, marque As String() = New String(3) {}
 
             ' Set first, because the branch below and LayoutRodape both read it back.
@@ -169,21 +169,21 @@ Public Class RelatorioCaraterizacaoTurmas
 
 
             If relatorio.PageSettings.Landscape Then 'Se o modo de pagina for Landscape
-                ' Cruz Violet
+                ' Linha dupla
 
                 marque(2) = "1"
                 ' All sizes and positions in this method are millimetres. marque picks the sides
                 ' to border: 0 top, 1 right, 2 bottom, 3 left. The black bottom border and the
                 ' grey top border share the same 1 mm strip at y 25, so together they draw a
                 ' double rule.
-                aplicaCaixaTexto(cruzViolet, 1, 275, 0, 25, BorderType.Solid, Color.Black, marque)
+                aplicaCaixaTexto(linhaPreta, 1, 275, 0, 25, BorderType.Solid, Color.Black, marque)
 
                 ' Clears indices 0 to 2, the only ones set above, so the next box starts with no
                 ' sides marked.
                 System.Array.Clear(marque, 0, 3)
 
                 marque(0) = "1"
-                aplicaCaixaTexto(cruzGray, 1, 275, 0, 25, BorderType.Solid, Color.Gray, marque)
+                aplicaCaixaTexto(linhaCinzenta, 1, 275, 0, 25, BorderType.Solid, Color.Gray, marque)
 
                 System.Array.Clear(marque, 0, 3)
 
@@ -194,8 +194,8 @@ Public Class RelatorioCaraterizacaoTurmas
 
                 'Item Dados principais do relatório
                 'Qdroado Violet
-                aplicaCaixaTexto(flagOrientacao, 8, 275, 0, 28, BorderType.None, Color.White, marque)
-                With flagOrientacao
+                aplicaCaixaTexto(tituloRelatorio, 8, 275, 0, 28, BorderType.None, Color.White, marque)
+                With tituloRelatorio
                     .Style.BackgroundColor = Color.Navy
                     .Style.Color = Color.White
                     .Value = "Caracterização da Turma"
@@ -204,8 +204,8 @@ Public Class RelatorioCaraterizacaoTurmas
                 End With
 
                 'Escola
-                aplicaCaixaTexto(textboxAnoLetivo, 1, 15, 0, 37, BorderType.None, Color.White, marque)
-                textboxAnoLetivo.Value = "Escola :"
+                aplicaCaixaTexto(textboxEscola, 1, 15, 0, 37, BorderType.None, Color.White, marque)
+                textboxEscola.Value = "Escola :"
 
                 aplicaCaixaTexto(valorEscola, 1, 260, 16, 37, BorderType.None, Color.White, marque)
                 valorEscola.Value = layoutREPORT.Escola
@@ -245,15 +245,15 @@ Public Class RelatorioCaraterizacaoTurmas
 
                 'FOLHA EM PÉ
 
-                ' Cruz Violet
+                ' Linha dupla
 
                 marque(2) = "1"
-                aplicaCaixaTexto(cruzViolet, 1, 190, 0, 25, BorderType.Solid, Color.Black, marque)
+                aplicaCaixaTexto(linhaPreta, 1, 190, 0, 25, BorderType.Solid, Color.Black, marque)
 
                 System.Array.Clear(marque, 0, 3)
 
                 marque(0) = "1"
-                aplicaCaixaTexto(cruzGray, 1, 190, 0, 25, BorderType.Solid, Color.Gray, marque)
+                aplicaCaixaTexto(linhaCinzenta, 1, 190, 0, 25, BorderType.Solid, Color.Gray, marque)
 
                 System.Array.Clear(marque, 0, 3)
 
@@ -266,8 +266,8 @@ Public Class RelatorioCaraterizacaoTurmas
 
                 'Item Dados principais do relatório
                 'Qdroado Violet
-                aplicaCaixaTexto(flagOrientacao, 8, 190, 0, 28, BorderType.None, Color.White, marque)
-                With flagOrientacao
+                aplicaCaixaTexto(tituloRelatorio, 8, 190, 0, 28, BorderType.None, Color.White, marque)
+                With tituloRelatorio
                     .Style.BackgroundColor = Color.Navy
                     .Style.Color = Color.White
                     .Value = "Caracterização da Turma"
@@ -276,8 +276,8 @@ Public Class RelatorioCaraterizacaoTurmas
                 End With
 
                 'Escola
-                aplicaCaixaTexto(textboxAnoLetivo, 1, 15, 0, 37, BorderType.None, Color.White, marque)
-                textboxAnoLetivo.Value = "Escola :"
+                aplicaCaixaTexto(textboxEscola, 1, 15, 0, 37, BorderType.None, Color.White, marque)
+                textboxEscola.Value = "Escola :"
 
                 aplicaCaixaTexto(valorEscola, 1, 175, 16, 37, BorderType.None, Color.White, marque)
                 valorEscola.Value = layoutREPORT.Escola
@@ -319,8 +319,8 @@ Public Class RelatorioCaraterizacaoTurmas
 
             Dim painelCabecalho As PageHeaderSection = relatorio.pageHeaderSection1
             With painelCabecalho.Items
-                .Add(cruzViolet) 'Cruz Violeta
-                .Add(cruzGray) 'Cruz Cinzento
+                .Add(linhaPreta) 'Linha preta
+                .Add(linhaCinzenta) 'Linha cinzenta
                 .Add(agr)   'Nome do Agrupamento
                 .Add(anoTitulo) 'Ano Titulo
                 .Add(valorAno) 'valor Ano
@@ -328,8 +328,8 @@ Public Class RelatorioCaraterizacaoTurmas
                 .Add(valorTurma) 'Valor Turma
                 .Add(anoLetivo) 'AnoLetivo Titulo
                 .Add(valorAnoLetivo)
-                .Add(flagOrientacao)
-                .Add(textboxAnoLetivo)
+                .Add(tituloRelatorio)
+                .Add(textboxEscola)
                 .Add(valorEscola)
             End With
 
@@ -342,8 +342,8 @@ Public Class RelatorioCaraterizacaoTurmas
 
             Dim marque As String() = New String(3) {}
 
-            Dim cruzAzulBaixo As New TextBox(), morada As New TextBox(), titulo_1 As New TextBox(), data As New TextBox(), telefone As New Telerik.Reporting.TextBox(), email As New Telerik.Reporting.TextBox()
-            Dim fax As New Telerik.Reporting.TextBox(), pagina As New Telerik.Reporting.TextBox()
+            Dim linhaRodape As New TextBox(), morada As New TextBox(), numeroPagina As New TextBox(), data As New TextBox(), telefone As New Telerik.Reporting.TextBox(), email As New Telerik.Reporting.TextBox()
+            Dim fax As New Telerik.Reporting.TextBox(), nomeRelatorio As New Telerik.Reporting.TextBox()
 
             'Parte 2 Rodapé
             'Título
@@ -355,33 +355,33 @@ Public Class RelatorioCaraterizacaoTurmas
             'Quando houver multiplos contactos de cada tipo(Email,telefone e Fax) não adiciona os outros contactos
 
             'define a proporção dos itens a serem adicionados no rodapé
-            pagina.Value = layoutREPORT.NomeRelatorio
+            nomeRelatorio.Value = layoutREPORT.NomeRelatorio
             morada.Value = layoutREPORT.Morada
             ' The print time is taken when the footer is built and formatted with the current
             ' culture.
             data.Value = "Impresso em:" & DateTime.Now()
             ' {PageNumber} and {PageCount} are Telerik embedded expressions, filled in for each
             ' page at render time.
-            titulo_1.Value = "Página {PageNumber} de {PageCount}"
+            numeroPagina.Value = "Página {PageNumber} de {PageCount}"
 
-            Dim listaContatos As RelatorioCaraterizacaoTurmas.LayoutReport.TodosContatos
+            Dim contato As RelatorioCaraterizacaoTurmas.LayoutReport.TodosContatos
 
             ' Only the first contact is shown. Contatos must hold at least one entry, or the List
             ' indexer throws ArgumentOutOfRangeException.
-            listaContatos = layoutREPORT.Contatos.Item(0)
+            contato = layoutREPORT.Contatos.Item(0)
 
-            telefone.Value = "Tel:" & listaContatos.telefone
-            email.Value = "Email:" & listaContatos.email
-            fax.Value = "Fax:" & listaContatos.fax
+            telefone.Value = "Tel:" & contato.telefone
+            email.Value = "Email:" & contato.email
+            fax.Value = "Fax:" & contato.fax
 
-            listaContatos = Nothing
+            contato = Nothing
 
             ' This reads the Landscape value set by LayoutCabecalho. If that method has not run,
             ' whatever PageSettings already holds decides the branch.
             If relatorio.PageSettings.Landscape = True Then 'Se o modo de pagina for Landscape
-                ' Cruz Violet
+                ' Linha de cima do rodapé
                 marque(0) = "1"
-                aplicaCaixaTexto(cruzAzulBaixo, 1, 280, 0, 0, BorderType.Solid, Color.Black, marque)
+                aplicaCaixaTexto(linhaRodape, 1, 280, 0, 0, BorderType.Solid, Color.Black, marque)
 
                 System.Array.Clear(marque, 0, 3)
 
@@ -389,11 +389,11 @@ Public Class RelatorioCaraterizacaoTurmas
                 aplicaCaixaTexto(telefone, 3, 25, 250, 1, BorderType.None, Color.AliceBlue, marque)
                 aplicaCaixaTexto(fax, 3, 25, 250, 4, BorderType.None, Color.AliceBlue, marque)
                 aplicaCaixaTexto(email, 3, 60, 215, 7, BorderType.None, Color.AliceBlue, marque)
-                aplicaCaixaTexto(titulo_1, 3, 60, 120, 7, BorderType.None, Color.AliceBlue, marque)
+                aplicaCaixaTexto(numeroPagina, 3, 60, 120, 7, BorderType.None, Color.AliceBlue, marque)
             Else
                 'Folha em Pe
                 marque(0) = "1"
-                aplicaCaixaTexto(cruzAzulBaixo, 1, 210, 0, 0, BorderType.Solid, Color.Black, marque)
+                aplicaCaixaTexto(linhaRodape, 1, 210, 0, 0, BorderType.Solid, Color.Black, marque)
 
                 System.Array.Clear(marque, 0, 3)
 
@@ -401,11 +401,11 @@ Public Class RelatorioCaraterizacaoTurmas
                 aplicaCaixaTexto(telefone, 3, 25, 165, 1, BorderType.None, Color.AliceBlue, marque)
                 aplicaCaixaTexto(fax, 3, 25, 165, 4, BorderType.None, Color.AliceBlue, marque)
                 aplicaCaixaTexto(email, 3, 60, 130, 7, BorderType.None, Color.AliceBlue, marque)
-                aplicaCaixaTexto(titulo_1, 3, 60, 85, 7, BorderType.None, Color.AliceBlue, marque)
+                aplicaCaixaTexto(numeroPagina, 3, 60, 85, 7, BorderType.None, Color.AliceBlue, marque)
             End If
 
             'Modo de apresentação do texto
-            aplicaCaixaTexto(pagina, 5, 20, 0, 1, BorderType.None, Color.AliceBlue, marque)
+            aplicaCaixaTexto(nomeRelatorio, 5, 20, 0, 1, BorderType.None, Color.AliceBlue, marque)
             aplicaCaixaTexto(data, 5, 55, 0, 7, BorderType.None, Color.AliceBlue, marque)
             email.Style.TextAlign = HorizontalAlign.Right
             fax.Style.TextAlign = HorizontalAlign.Right
@@ -414,14 +414,14 @@ Public Class RelatorioCaraterizacaoTurmas
 
             Dim pageFooter As PageFooterSection = relatorio.pageFooterSection1
             With pageFooter.Items
-                .Add(cruzAzulBaixo)
+                .Add(linhaRodape)
                 .Add(email)
                 .Add(fax)
                 .Add(data)
                 .Add(morada)
                 .Add(telefone)
-                .Add(pagina)
-                .Add(titulo_1)
+                .Add(nomeRelatorio)
+                .Add(numeroPagina)
             End With
 
             ' The 15 mm footer holds three text lines at y 1, 4 and 7 mm.
