@@ -495,11 +495,11 @@ Public Class RelatorioCaraterizacaoTurmas
     Public Class AdicionarItemCaraterizacao
 
         ''' <summary>
-        ''' locationCm and sizeCm are read as millimetres. With personalizavel False the result is a
+        ''' locationMm and sizeMm are in millimetres. With personalizavel False the result is a
         ''' bordered, centred value box. With True it is a borderless, right-aligned label. content
         ''' must not be Nothing, because Count reads its length.
         ''' </summary>
-        Private Function CreateTextBox(ByVal content As String, ByVal locationCm As System.Drawing.Point, ByVal sizeCm As System.Drawing.Point, ByVal personalizavel As Boolean) As Telerik.Reporting.TextBox
+        Private Function CreateTextBox(ByVal content As String, ByVal locationMm As System.Drawing.Point, ByVal sizeMm As System.Drawing.Point, ByVal personalizavel As Boolean) As Telerik.Reporting.TextBox
             Dim novaCaixa As New Telerik.Reporting.TextBox()
             If personalizavel = False Then
 
@@ -522,7 +522,7 @@ Public Class RelatorioCaraterizacaoTurmas
                     ' "Caixa402".
                     If content.Count > 8 And content.Count <= 13 Then
                         .Style.Font.Size = Telerik.Reporting.Drawing.Unit.Point(6)
-                        .Name = "Caixa" & locationCm.X & locationCm.Y
+                        .Name = "Caixa" & locationMm.X & locationMm.Y
                     Else
                         .Style.Font.Size = Telerik.Reporting.Drawing.Unit.Point(8)
                     End If
@@ -537,8 +537,8 @@ Public Class RelatorioCaraterizacaoTurmas
             novaCaixa.Value = content
 
             'Adicionar Coordenadas da Caixa e o Tamanho da Caixa
-            novaCaixa.Location = New Telerik.Reporting.Drawing.PointU(Telerik.Reporting.Drawing.Unit.Mm(locationCm.X), Telerik.Reporting.Drawing.Unit.Mm(locationCm.Y))
-            novaCaixa.Size = New Telerik.Reporting.Drawing.SizeU(Telerik.Reporting.Drawing.Unit.Mm(sizeCm.X), Telerik.Reporting.Drawing.Unit.Mm(sizeCm.Y))
+            novaCaixa.Location = New Telerik.Reporting.Drawing.PointU(Telerik.Reporting.Drawing.Unit.Mm(locationMm.X), Telerik.Reporting.Drawing.Unit.Mm(locationMm.Y))
+            novaCaixa.Size = New Telerik.Reporting.Drawing.SizeU(Telerik.Reporting.Drawing.Unit.Mm(sizeMm.X), Telerik.Reporting.Drawing.Unit.Mm(sizeMm.Y))
 
             novaCaixa.Style.Color = Color.Black
             novaCaixa.Multiline = True
@@ -594,27 +594,27 @@ Public Class RelatorioCaraterizacaoTurmas
             Return painel
         End Function
 
-        Private Function PosicionamentoComponentes(ByVal CoordenadasParam As Int16(), ByVal ListaObjetos As CategoriaCaraterizacao, ByVal painel As Telerik.Reporting.Panel, ByVal orientacaoH As Boolean) As Telerik.Reporting.Panel
+        Private Function PosicionamentoComponentes(ByVal coordenadas As Int16(), ByVal categoria As CategoriaCaraterizacao, ByVal painel As Telerik.Reporting.Panel, ByVal orientacaoH As Boolean) As Telerik.Reporting.Panel
 
-            Dim caixaTexto1 As Telerik.Reporting.TextBox, caixaTexto2 As Telerik.Reporting.TextBox
+            Dim caixaDesignacao As Telerik.Reporting.TextBox, caixaValor As Telerik.Reporting.TextBox
 
-            For Each objetosOpcoes As CategoriaCaraterizacao.OpcaoCaraterizacao In ListaObjetos.Opcoes
+            For Each opcao As CategoriaCaraterizacao.OpcaoCaraterizacao In categoria.Opcoes
                 'Criar o Conteudo para o Painel
 
-                caixaTexto1 = CreateTextBox(objetosOpcoes.Designacao, New System.Drawing.Point(CoordenadasParam(0), CoordenadasParam(1)), New System.Drawing.Point(20, 10), True)
+                caixaDesignacao = CreateTextBox(opcao.Designacao, New System.Drawing.Point(coordenadas(0), coordenadas(1)), New System.Drawing.Point(20, 10), True)
 
                 ' Each option takes 27 mm: a 20 mm label, a 1 mm gap and a 6 mm value box.
-                CoordenadasParam(0) = CoordenadasParam(0) + 21
-                caixaTexto2 = CreateTextBox(objetosOpcoes.Valor, New System.Drawing.Point(CoordenadasParam(0), CoordenadasParam(1)), New System.Drawing.Point(6, 10), False)
-                CoordenadasParam(0) = CoordenadasParam(0) + 6
+                coordenadas(0) = coordenadas(0) + 21
+                caixaValor = CreateTextBox(opcao.Valor, New System.Drawing.Point(coordenadas(0), coordenadas(1)), New System.Drawing.Point(6, 10), False)
+                coordenadas(0) = coordenadas(0) + 6
 
-                painel.Items.Add(caixaTexto1)
-                painel.Items.Add(caixaTexto2)
+                painel.Items.Add(caixaDesignacao)
+                painel.Items.Add(caixaValor)
 
                 ' Items.Count is twice the number of options placed so far, because each option
                 ' adds a label and a value. coordenadaXY uses this count to tell when a row is
                 ' full.
-                painel.Height = coordenadaXY(orientacaoH, ListaObjetos, painel.Items.Count, CoordenadasParam, painel.Height)
+                painel.Height = coordenadaXY(orientacaoH, categoria, painel.Items.Count, coordenadas, painel.Height)
             Next
 
             Return painel
@@ -622,10 +622,10 @@ Public Class RelatorioCaraterizacaoTurmas
         End Function
 
 
-        Public Function AdicionaATabela(ByVal Componente As PainelObjeto, ByVal flag As Boolean, ByVal relatorioReal As RelatorioCaraterizacaoTurmas) As RelatorioCaraterizacaoTurmas
+        Public Function AdicionaATabela(ByVal Componente As PainelObjeto, ByVal acrescentaLinha As Boolean, ByVal relatorioReal As RelatorioCaraterizacaoTurmas) As RelatorioCaraterizacaoTurmas
             'criação do Grupo da Tabela
             Dim grupoTablePaineis As New Telerik.Reporting.TableGroup()
-            Dim tabelaCabecalho As New Telerik.Reporting.TableBodyRow()
+            Dim novaLinha As New Telerik.Reporting.TableBodyRow()
 
             grupoTablePaineis.GroupKeepTogether = True
 
@@ -656,10 +656,10 @@ Public Class RelatorioCaraterizacaoTurmas
             'Colocar as caracteristicas ao painel que vai conter os paineis
             panelAgrupador.KeepTogether = True
 
-            ' The first group (flag False) fills the single body row made in the constructor.
+            ' The first group (acrescentaLinha False) fills the single body row made in the constructor.
             ' Later groups append a new row and fill that one, always in column 0.
-            If flag = True Then
-                relatorioReal.TabelaPaineis.Body.Rows.Add(tabelaCabecalho)
+            If acrescentaLinha = True Then
+                relatorioReal.TabelaPaineis.Body.Rows.Add(novaLinha)
             End If
 
             relatorioReal.TabelaPaineis.Body.SetCellContent(relatorioReal.TabelaPaineis.Body.Rows.Count - 1, 0, panelAgrupador)
@@ -682,21 +682,21 @@ Public Class RelatorioCaraterizacaoTurmas
 
             'Variaveis 
             Dim Posicao As Int16() = New Int16(1) {40, 2}
-            Dim flag_painel As Boolean = False
-            Dim obectosPosicao As List(Of CategoriaCaraterizacao) = New List(Of CategoriaCaraterizacao)
+            Dim acrescentaLinha As Boolean = False
+            Dim categorias As List(Of CategoriaCaraterizacao) = New List(Of CategoriaCaraterizacao)
             Dim relatorioPaineis As New RelatorioCaraterizacaoTurmas
             Dim tempPaineis As PainelObjeto = New PainelObjeto
 
-            For Each itemObjeto In Objetos.OrderBy(Function(x) x.Ordem)
-                obectosPosicao = itemObjeto.Itens
+            For Each grupo In Objetos.OrderBy(Function(x) x.Ordem)
+                categorias = grupo.Itens
                 'TItulo do objeto
                 Dim ObjetoTitulo As New Telerik.Reporting.TextBox()
-                ObjetoTitulo.Value = itemObjeto.Titulo
+                ObjetoTitulo.Value = grupo.Titulo
                 ObjetoTitulo.Size = New Telerik.Reporting.Drawing.SizeU(Telerik.Reporting.Drawing.Unit.Mm(40), Telerik.Reporting.Drawing.Unit.Mm(10))
                 ObjetoTitulo.Style.VerticalAlign = VerticalAlign.Bottom
                 tempPaineis.Titulo = ObjetoTitulo
 
-                For Each dev_objeto In obectosPosicao
+                For Each categoria In categorias
 
                     ' The clone lets every category panel start at x 40, y 2.
                     ' PosicionamentoComponentes changes the copy in place and leaves Posicao
@@ -705,12 +705,12 @@ Public Class RelatorioCaraterizacaoTurmas
 
                     'Criação do Painel 
                     Dim painel As New Telerik.Reporting.Panel()
-                    painel.Name = dev_objeto.Titulo
+                    painel.Name = categoria.Titulo
                     painel.Height = Telerik.Reporting.Drawing.Unit.Mm(4)
                     painel.Width = Telerik.Reporting.Drawing.Unit.Mm(190)
 
                     PersonalizacaoPainel(painel, orientacaoH)
-                    painel = PosicionamentoComponentes(Posicao_Copia, dev_objeto, painel, orientacaoH)
+                    painel = PosicionamentoComponentes(Posicao_Copia, categoria, painel, orientacaoH)
 
                     'Colocar o total em cada uma das opções de caraterização
                     'Posicionamento do Total
@@ -736,22 +736,22 @@ Public Class RelatorioCaraterizacaoTurmas
 
 
                     'Caixa Total
-                    If dev_objeto.ExibirTotal = True Then
+                    If categoria.ExibirTotal = True Then
                         'Legenda Total
                         Dim totalLegenda As TextBox = CreateTextBox("Total", New System.Drawing.Point(optionTotalMedia(0), Posicao_Copia(1)), New System.Drawing.Point(10, 8), True)
                         totalLegenda.Name = "totalLegenda"
-                        Dim caixaTotal As Telerik.Reporting.TextBox = CreateTextBox(dev_objeto.Total, New System.Drawing.Point(optionTotalMedia(1), Posicao_Copia(1)), New System.Drawing.Point(6, 10), False)
+                        Dim caixaTotal As Telerik.Reporting.TextBox = CreateTextBox(categoria.Total, New System.Drawing.Point(optionTotalMedia(1), Posicao_Copia(1)), New System.Drawing.Point(6, 10), False)
                         caixaTotal.Name = "valorTotal"
 
                         painel.Items.Add(totalLegenda)
                         painel.Items.Add(caixaTotal)
                     End If
                     'Caixa Media
-                    If dev_objeto.Media <> 0.0 Then
+                    If categoria.Media <> 0.0 Then
                         'Legenda Media
                         Dim mediaLegenda As Telerik.Reporting.TextBox = CreateTextBox("Média", New System.Drawing.Point(optionTotalMedia(2), Posicao_Copia(1)), New System.Drawing.Point(10, 8), True)
                         mediaLegenda.Name = "mediaLegenda"
-                        Dim caixaMedia As Telerik.Reporting.TextBox = CreateTextBox(dev_objeto.Media, New System.Drawing.Point(optionTotalMedia(3), Posicao_Copia(1)), New System.Drawing.Point(10, 10), False)
+                        Dim caixaMedia As Telerik.Reporting.TextBox = CreateTextBox(categoria.Media, New System.Drawing.Point(optionTotalMedia(3), Posicao_Copia(1)), New System.Drawing.Point(10, 10), False)
                         caixaMedia.Name = "valorMedia"
 
                         painel.Items.Add(mediaLegenda)
@@ -763,7 +763,7 @@ Public Class RelatorioCaraterizacaoTurmas
                     painel.Height = painel.Height + Telerik.Reporting.Drawing.Unit.Mm(10)
 
                     'Adicionar o cabeçalho do Painel 
-                    Dim cabecalhoLinha As Telerik.Reporting.TextBox = CreateTextBox(dev_objeto.Titulo, New Point(0, 0), New Point(40, 0), True)
+                    Dim cabecalhoLinha As Telerik.Reporting.TextBox = CreateTextBox(categoria.Titulo, New Point(0, 0), New Point(40, 0), True)
                     With cabecalhoLinha
                         .Style.Color = Color.Navy
                         .Style.TextAlign = HorizontalAlign.Center
@@ -779,36 +779,36 @@ Public Class RelatorioCaraterizacaoTurmas
 
                     tempPaineis.Paineis.Add(painel)
                 Next
-                relatorioPaineis = AdicionaATabela(tempPaineis, flag_painel, relatorioPaineis)
+                relatorioPaineis = AdicionaATabela(tempPaineis, acrescentaLinha, relatorioPaineis)
                 'Adiconar os itens em cada painel reiniciar os paineis com o painelObjeto = novo (Talvez Mudar)
                 tempPaineis = New PainelObjeto
                 ' From now on AdicionaATabela appends a body row instead of reusing the
                 ' constructor's row.
-                flag_painel = True
+                acrescentaLinha = True
             Next
 
             'CHAMAR RELAÇÃO ENTRE OS TAMANHOS
 
-            Dim painelHorizonal As ReportItemBase = relatorioPaineis.Items.FirstOrDefault(Function(x) x.Name = "detail")
+            Dim seccaoDetalhe As ReportItemBase = relatorioPaineis.Items.FirstOrDefault(Function(x) x.Name = "detail")
 
-            If painelHorizonal Is Nothing Then Return relatorioPaineis
+            If seccaoDetalhe Is Nothing Then Return relatorioPaineis
 
-            Dim tabela As ReportItemBase = painelHorizonal.Items.FirstOrDefault()
+            Dim tabela As ReportItemBase = seccaoDetalhe.Items.FirstOrDefault()
 
             If tabela Is Nothing Then Return relatorioPaineis
 
-            For Each dev_linhaItemPainel In tabela.Items.Where(Function(x) TypeOf x Is Telerik.Reporting.Panel)
+            For Each linha In tabela.Items.Where(Function(x) TypeOf x Is Telerik.Reporting.Panel)
 
-                For Each dev_painel In dev_linhaItemPainel.Items.Where(Function(x) TypeOf x Is Telerik.Reporting.Panel)
+                For Each painelCategoria In linha.Items.Where(Function(x) TypeOf x Is Telerik.Reporting.Panel)
 
-                    Dim dev_TextBoxes As IEnumerable(Of Telerik.Reporting.TextBox) = dev_painel.Items.Where(Function(x) TypeOf x Is Telerik.Reporting.TextBox).Select(Function(t) DirectCast(t, Telerik.Reporting.TextBox))
+                    Dim caixasTexto As IEnumerable(Of Telerik.Reporting.TextBox) = painelCategoria.Items.Where(Function(x) TypeOf x Is Telerik.Reporting.TextBox).Select(Function(t) DirectCast(t, Telerik.Reporting.TextBox))
 
                     ' If any label in a panel was set to 6 pt, every other text box in that panel
                     ' also drops to 6 pt, so labels and values match. The Total, Média and
                     ' row-header boxes keep their size. They are found by the names set above, so
                     ' renaming them changes this behaviour.
-                    If dev_TextBoxes.Where(Function(x) x.Style.Font.Size = Unit.Point(6)).Count > 0 Then
-                        dev_TextBoxes.Where(Function(x) x.Style.Font.Size <> Unit.Point(6) AndAlso Not {"totalLegenda", "valorTotal", "mediaLegenda", "valorMedia", "cabecalhoLinha"}.Contains(x.Name)).ToList().ForEach(Sub(x) x.Style.Font.Size = Unit.Point(6))
+                    If caixasTexto.Where(Function(x) x.Style.Font.Size = Unit.Point(6)).Count > 0 Then
+                        caixasTexto.Where(Function(x) x.Style.Font.Size <> Unit.Point(6) AndAlso Not {"totalLegenda", "valorTotal", "mediaLegenda", "valorMedia", "cabecalhoLinha"}.Contains(x.Name)).ToList().ForEach(Sub(x) x.Style.Font.Size = Unit.Point(6))
                     End If
 
                 Next
