@@ -374,8 +374,6 @@ Public Class RelatorioCaraterizacaoTurmas
             email.Value = "Email:" & contato.email
             fax.Value = "Fax:" & contato.fax
 
-            contato = Nothing
-
             ' This reads the Landscape value set by LayoutCabecalho. If that method has not run,
             ' whatever PageSettings already holds decides the branch.
             If relatorio.PageSettings.Landscape = True Then 'Se o modo de pagina for Landscape
@@ -448,8 +446,7 @@ Public Class RelatorioCaraterizacaoTurmas
                 .MimeType = "image/jpeg"
             End With
 
-            Dim itens As ReportItemBase() = {imagem}
-            relatorio.pageHeaderSection1.Items.AddRange(itens)
+            relatorio.pageHeaderSection1.Items.Add(imagem)
         End Sub
 
 
@@ -683,12 +680,10 @@ Public Class RelatorioCaraterizacaoTurmas
             'Variaveis 
             Dim Posicao As Int16() = New Int16(1) {40, 2}
             Dim acrescentaLinha As Boolean = False
-            Dim categorias As List(Of CategoriaCaraterizacao) = New List(Of CategoriaCaraterizacao)
             Dim relatorioPaineis As New RelatorioCaraterizacaoTurmas
             Dim tempPaineis As PainelObjeto = New PainelObjeto
 
             For Each grupo In Objetos.OrderBy(Function(x) x.Ordem)
-                categorias = grupo.Itens
                 'TItulo do objeto
                 Dim ObjetoTitulo As New Telerik.Reporting.TextBox()
                 ObjetoTitulo.Value = grupo.Titulo
@@ -696,7 +691,7 @@ Public Class RelatorioCaraterizacaoTurmas
                 ObjetoTitulo.Style.VerticalAlign = VerticalAlign.Bottom
                 tempPaineis.Titulo = ObjetoTitulo
 
-                For Each categoria In categorias
+                For Each categoria In grupo.Itens
 
                     ' The clone lets every category panel start at x 40, y 2.
                     ' PosicionamentoComponentes changes the copy in place and leaves Posicao
