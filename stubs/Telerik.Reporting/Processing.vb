@@ -45,11 +45,11 @@ Namespace Global.Telerik.Reporting.Processing
         Public Sub New(relatorio As Report)
             Me.relatorio = relatorio
             ' A4 is the only PaperKind that the report uses.
-            larguraPagina = 210 * 72 / 25.4
-            alturaPagina = 297 * 72 / 25.4
+            larguraPagina = Unit.Mm(210).Points
+            alturaPagina = Unit.Mm(297).Points
             If relatorio.PageSettings.Landscape Then
-                larguraPagina = 297 * 72 / 25.4
-                alturaPagina = 210 * 72 / 25.4
+                larguraPagina = Unit.Mm(297).Points
+                alturaPagina = Unit.Mm(210).Points
             End If
         End Sub
 
