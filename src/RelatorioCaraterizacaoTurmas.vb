@@ -160,7 +160,7 @@ Public Class RelatorioCaraterizacaoTurmas
             ' Set first, because the branch below and LayoutRodape both read it back.
             relatorio.PageSettings.Landscape = layoutREPORT.orientacaoFolha
 
-            '1º Definir o estilo do TextBox
+            'Definir o estilo do TextBox
 
             relatorio.PageSettings.Margins.Bottom = Telerik.Reporting.Drawing.Unit.Mm(0)
             relatorio.PageSettings.Margins.Left = Telerik.Reporting.Drawing.Unit.Mm(10)
@@ -345,7 +345,7 @@ Public Class RelatorioCaraterizacaoTurmas
             Dim linhaRodape As New TextBox(), morada As New TextBox(), numeroPagina As New TextBox(), data As New TextBox(), telefone As New Telerik.Reporting.TextBox(), email As New Telerik.Reporting.TextBox()
             Dim fax As New Telerik.Reporting.TextBox(), nomeRelatorio As New Telerik.Reporting.TextBox()
 
-            'Parte 2 Rodapé
+            'Rodapé
             'Título
             '----------------------------
             'Morada____|__910005689___|
@@ -775,7 +775,7 @@ Public Class RelatorioCaraterizacaoTurmas
                     tempPaineis.Paineis.Add(painel)
                 Next
                 relatorioPaineis = AdicionaATabela(tempPaineis, acrescentaLinha, relatorioPaineis)
-                'Adiconar os itens em cada painel reiniciar os paineis com o painelObjeto = novo (Talvez Mudar)
+                'Adiconar os itens em cada painel reiniciar os paineis com o painelObjeto = novo
                 tempPaineis = New PainelObjeto
                 ' From now on AdicionaATabela appends a body row instead of reusing the
                 ' constructor's row.
